@@ -145,28 +145,18 @@ Public Class ProgressReporter
         Select Case sDefId
             ' classInst is late bound. Each class must expose XlsToMdbInitType, GetFileNames,
             ' GetSheetNames, GetDocumentNames and XlsToMdb. An unknown id returns 999.
-            Case "9020009"
-                classInst = New cls9020009
             Case "9082191"
                 classInst = New ExcelToMdbImporter
-            Case "9170001"
-                classInst = New cls9170001
             Case "9270009"
                 classInst = New ExcelDbImporter
             Case "9271401"
                 classInst = New SheetConverter
             Case "9271402"
                 classInst = New WorkbookImporter
-            Case "9271403"
-                classInst = New cls9271403
-            Case "9271404"
-                classInst = New cls9271404
             Case "9271405"
                 classInst = New EstimateSheetConverter
             Case "9330001"
                 classInst = New ReportExporter
-            Case "9400001"
-                classInst = New cls9400001
             Case "9440001"
                 classInst = New EstimateSheetImporter
             Case "9440002"
@@ -196,6 +186,7 @@ Public Class ProgressReporter
                     classInst.XlsToMdb(xlsBook(nConvertFile(n)), ThatsNull(sSheetNames(n)))
                 End If
             Next n
+            Call CloseXls(xlsBook)
 
             Call gclsXls.ProgressSub("エクセル変換を終了中...", "4/4", 100)
 
