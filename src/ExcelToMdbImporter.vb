@@ -654,7 +654,7 @@ Public Class ExcelToMdbImporter
         ' Makes sure a second element exists. A code with no "-" then adds 0 for the second part.
         ReDim Preserve as0(1)
         i = CInt(GetNumInText(as0(0)))
-        j = CInt(GetNumInText(as0(1)))
+        j = Val(GetNumInText(as0(1)))
         ' The second part must stay below 1000 to keep keys distinct. For example, 1-1000 and 2-0
         ' both give 2000.
         GetValNumber = i * 1000 + j
