@@ -4,8 +4,8 @@
 Public Class XLSheet
     Private ReadOnly mName As String
     Private ReadOnly mCells(,) As XLCell
-    Private ReadOnly mRows As XLRowCollection
-    Private ReadOnly mColumns As XLColumnCollection
+    Private ReadOnly mRows As XLRangeCollection
+    Private ReadOnly mColumns As XLRangeCollection
 
     Friend Sub New(name As String, rows As List(Of Object()))
         Dim columnCount As Integer = 0
@@ -19,8 +19,8 @@ Public Class XLSheet
                 mCells(r, c) = New XLCell With {.Value = rows(r)(c)}
             Next
         Next
-        mRows = New XLRowCollection(rows.Count)
-        mColumns = New XLColumnCollection(columnCount)
+        mRows = New XLRangeCollection(rows.Count)
+        mColumns = New XLRangeCollection(columnCount)
     End Sub
 
     Public ReadOnly Property Name As String
@@ -29,13 +29,13 @@ Public Class XLSheet
         End Get
     End Property
 
-    Public ReadOnly Property Rows As XLRowCollection
+    Public ReadOnly Property Rows As XLRangeCollection
         Get
             Return mRows
         End Get
     End Property
 
-    Public ReadOnly Property Columns As XLColumnCollection
+    Public ReadOnly Property Columns As XLRangeCollection
         Get
             Return mColumns
         End Get
@@ -53,21 +53,8 @@ Public Class XLSheet
     End Property
 End Class
 
-Public Class XLRowCollection
-    Private ReadOnly mCount As Integer
-
-    Friend Sub New(count As Integer)
-        mCount = count
-    End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return mCount
-        End Get
-    End Property
-End Class
-
-Public Class XLColumnCollection
+''' <summary>The used rows or columns of a sheet: only their count.</summary>
+Public Class XLRangeCollection
     Private ReadOnly mCount As Integer
 
     Friend Sub New(count As Integer)
