@@ -5,7 +5,7 @@
 Public Class frmDefOpen
     Inherits Form
 
-    Private WithEvents lstDef As New ListBox
+    Private ReadOnly lstDef As New ListBox
     Private WithEvents btnOK As New Button
     Private ReadOnly btnCancel As New Button
     Private msDefId As String = ""
@@ -46,7 +46,7 @@ Public Class frmDefOpen
         End Get
     End Property
 
-    Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click, lstDef.DoubleClick
+    Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click
         msDefId = ThatsNull(lstDef.SelectedItem)
         mbCancel = False
         DialogResult = DialogResult.OK
