@@ -49,7 +49,6 @@ Public Class cls1010013Csv
         For n = 0 To sRecords.Count - 1
             sFields = sRecords(n)
             ReDim Preserve sFields(genumCol.eLast - genumCol.eMusi + 4)
-            Array.Clear(sData, 0, sData.Length)
             For l = genumCol.eMusi To genumCol.eLast
                 sData(l) = sFields(l - genumCol.eMusi + 4)
             Next

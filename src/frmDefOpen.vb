@@ -49,6 +49,5 @@ Public Class frmDefOpen
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click
         msDefId = ThatsNull(lstDef.SelectedItem)
         mbCancel = False
-        DialogResult = DialogResult.OK
     End Sub
 End Class
