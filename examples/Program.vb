@@ -25,6 +25,7 @@ Module Program
             nResult = mReporter.XlsToMdb(sBook, sDb, sDefId, 0, Nothing)
         End If
         Console.WriteLine("return value: " & nResult & If(mReporter.Cancel, " (cancelled)", ""))
+        If Not IO.File.Exists(sDb) Then Return 0
 
         Using cn As New SqliteConnection("Data Source=" & sDb & ";Version=3;")
             cn.Open()
