@@ -378,7 +378,7 @@ Public Class EstimateSheetConverter
                         Call SaveDBLineData(genumReport.eDaika1, lDaikaNo, 0, lWork2, uHyoshi)
                         sHinmei = uHyoshi(33)
                     End If
-                    For lWork1 = lRow + 6 To lRow + 38 Step 3
+                    For lWork1 = lRow + 6 To lRow + 39 Step 3
                         ' Detail lines end at the total or per-unit row, so those rows are never
                         ' stored as lines.
                         If .Item(lWork1 + 1, 1).Text = "＊＊＊合計＊＊＊" OrElse .Item(lWork1 + 1, 1).Text = "＊＊単位当り＊＊" Then Exit For

@@ -258,7 +258,7 @@ Public Class ExcelToMdbImporter
                     ElseIf s1 Like "単*号" Then
                         sCd(33) = s
                         sCd(34) = genumReport.eDaika4
-                    ElseIf s1 Like "Ｊ*号" Then
+                    ElseIf s1 Like "[JＪ]*号" Then
                         sCd(33) = s
                         sCd(34) = genumReport.eDaika5
                     End If
@@ -439,7 +439,7 @@ Public Class ExcelToMdbImporter
                     ElseIf s1 Like "単*号" Then
                         sCd(33) = s
                         sCd(34) = genumReport.eDaika4
-                    ElseIf s1 Like "Ｊ*号" Then
+                    ElseIf s1 Like "[JＪ]*号" Then
                         sCd(33) = s
                         sCd(34) = genumReport.eDaika5
                     End If
@@ -600,7 +600,7 @@ Public Class ExcelToMdbImporter
                     ElseIf s1 Like "単*号" Then
                         sCd(33) = s
                         sCd(34) = genumReport.eDaika4
-                    ElseIf s1 Like "Ｊ*号" Then
+                    ElseIf s1 Like "[JＪ]*号" Then
                         sCd(33) = s
                         sCd(34) = genumReport.eDaika5
                     End If

@@ -210,6 +210,7 @@ Public Class ProgressReporter
 
         XlsToMdb = nReturnCode
 
+        If Err.Number Then XlsToMdb = Err.Number
         If Err.Number Then Err.Clear()
     End Function
 
@@ -364,7 +365,7 @@ Public Class ProgressReporter
                         ReDim nConvertFile(xlsBook(n).Sheets.Count - 1)
                         For m = 0 To UBound(nConvertFile)
                             sSheetNames(m) = xlsBook(n).Sheets(m).Name
-                            nConvertFile(m) = 0
+                            nConvertFile(m) = n
                         Next
                     End If
                 End If
@@ -516,7 +517,7 @@ Public Class ProgressReporter
             '//ファイルの読み込み
             For n = 0 To UBound(nConvertFile)
                 If (nConvertFile(n) > -1) Then
-                    classInst.CsvToMdb(sFileFullName)
+                    nReturnCode = classInst.CsvToMdb(sFileFullName)
                 End If
             Next n
 
@@ -542,6 +543,7 @@ Public Class ProgressReporter
 
         CsvToMdb = nReturnCode
 
+        If Err.Number Then CsvToMdb = Err.Number
         If Err.Number Then Err.Clear()
     End Function
 

@@ -38,8 +38,8 @@ Public Class SheetConverter
 		On Error Resume Next
 		
 		sDocumentNames(0, 4) = "経費計算書"
-		sDocumentNames(0, 7) = "内訳書"
-		sDocumentNames(1, 7) = "第,号内訳書"
+		sDocumentNames(0, 6) = "内訳書"
+		sDocumentNames(1, 6) = "第,号内訳書"
 		sDocumentNames(0, 7) = "代価表"
 		sDocumentNames(1, 7) = "第,号代価表"
 		
@@ -218,7 +218,7 @@ Public Class SheetConverter
                 ' lines can have gaps.
                 lRecPage = lRecPage + 1
                 lRow = lRow + 2
-                If lRow Mod 32 = 0 Then
+                If (lRow + 1) Mod 32 = 0 Then
                     lPrintPage = lPrintPage + 1
                     lRow = lRow + 4
                 End If

@@ -45,6 +45,8 @@ Public Class cls1010013Csv
                 sRecords.Add(parser.ReadFields())
             Loop
         End Using
+        ' ProgressSub below clears Err, so a record that could not be read is returned from here.
+        CsvToMdb = Err.Number
 
         For n = 0 To sRecords.Count - 1
             sFields = sRecords(n)
@@ -56,8 +58,7 @@ Public Class cls1010013Csv
             gclsXls.ProgressSub("CSVファイルを読込中...", "3/4", 10 + Int((n + 1) / sRecords.Count * 80))
         Next
 
-        CsvToMdb = Err.Number
-
+        If Err.Number <> 0 Then CsvToMdb = Err.Number
         If Err.Number <> 0 Then ShowError()
         If Err.Number <> 0 Then Err.Clear()
     End Function

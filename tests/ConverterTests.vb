@@ -71,7 +71,8 @@ Public Class ConverterTests
         Dim cell = book.AddSheet("経費計算")
         cell(3, 1, "工事原価")
         cell(5, 2, "直  接  工  事  費") : cell(6, 4, "式") : cell(6, 6, "1") : cell(6, 15, "第1号内訳書")
-        cell(7, 2, "共通仮設費")
+        cell(33, 2, "名      称") : cell(35, 2, "現場管理費") : cell(36, 4, "式") : cell(36, 6, "1")
+        cell(37, 2, "共通仮設費")
         cell = book.AddSheet("内訳書")
         cell(0, 3, "1") : cell(2, 1, "仮設工事") : cell(4, 19, "式") : cell(4, 18, "1")
         cell(7, 3, "足場") : cell(7, 5, "枠組") : cell(8, 5, "H=10m") : cell(8, 8, "m2") : cell(8, 10, "120") : cell(8, 19, "A-3-12") : cell(8, 21, "号代価表")
@@ -87,6 +88,7 @@ Public Class ConverterTests
         Assert.Equal(0, Convert(ExpenseBook(), "expense.xlsx", "9271401"))
 
         Assert.Equal({"4/1/2/1|||||直接工事費||式|1|1|6",
+                      "4/1/15/2|||||現場管理費||式|1|0|0",
                       "6/1/0/2|||||仮設工事||式|1|1|6",
                       "6/1/1/2|||||足場|枠組 H=10m|m2|120|10312|7",
                       "6/1/2/2|||||養生||式|1|2|6",
@@ -138,6 +140,8 @@ Public Class ConverterTests
         cell(45, 2, "第1-2号代価表") : cell(44, 15, "枠組足場")
         cell(49, 1, "鋼製枠") : cell(50, 2, "W600") : cell(50, 25, "m2") : cell(50, 19, "6")
         cell(53, 1, "＊＊＊合計＊＊＊") : cell(53, 19, "6") : cell(53, 25, "m2")
+        cell(88, 2, "第1-3号代価表") : cell(87, 15, "養生")
+        cell(125, 1, "シート") : cell(126, 25, "m2") : cell(126, 19, "4")
         Return book
     End Function
 
@@ -149,7 +153,9 @@ Public Class ConverterTests
                       "4/0/2/1||||足場工|||式|1|0|0",
                       "4/0/3/1|||||枠組足場|W600\nH1800|m2|6|1002|6",
                       "6/1/0/2|||||枠組足場|\n|m2|6|1002|6",
-                      "6/1/1/2|||||鋼製枠|W600\n|m2|6|0|0"}, Written())
+                      "6/1/1/2|||||鋼製枠|W600\n|m2|6|0|0",
+                      "6/2/0/3|||||養生|\n|式|1|1003|6",
+                      "6/2/12/3|||||シート|\n|m2|4|0|0"}, Written())
     End Sub
 
     ''' <summary>9330001: sheets 工事内訳表 (4-row blocks) and 施工代価表 (40-row pages).</summary>

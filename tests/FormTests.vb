@@ -42,6 +42,20 @@ Public Class FormTests
         Assert.Equal(4, Rows().Length)
     End Sub
 
+    <Fact>
+    Public Sub UnusableWorkDatabaseReturnsAnErrorAfterItsMessage()
+        Dim sMessage As String = Nothing
+        IO.Directory.CreateDirectory(WorkDb)
+        WhenShown(Of Form)(Sub(frm)
+                               sMessage = frm.Text
+                               frm.Close()
+                           End Sub)
+
+        Assert.NotEqual(0, Convert(ConverterTests.BreakdownBook(), "breakdown.xlsx", "9440002"))
+
+        Assert.Equal("確認メッセージ", sMessage)
+    End Sub
+
     ''' <summary>Saves the 施工代価表 book with a table code repeated on its third page beside the main book.</summary>
     Private Sub SaveSecondBook()
         ConverterTests.DrawingBook("施工1号表", "施工2号表", "施工1号表").Save(IO.Path.Combine(Folder, "est(設計図書).xlsx"))

@@ -38,16 +38,17 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Public Sub CodeWithoutSecondPartPacksAsZero()
+    Public Sub CodesPackAsNumbersAndPointAtTheirReport()
         Dim book As New Book
         Dim cell = book.AddSheet("本工事費内訳書")
         cell(4, 0, "根切り") : cell(5, 5, "Ｂ12号")
         cell(7, 0, "埋戻し") : cell(8, 5, "Ｃ0003-0001号")
-        cell(10, 0, "直接工事費計")
+        cell(10, 0, "運搬") : cell(11, 5, "J0002-0001号")
+        cell(13, 0, "直接工事費計")
 
         Assert.Equal(0, Convert(book, "codes.xlsx", "9082191"))
 
-        Assert.Equal({"12000|6", "3001|7"}, Rows().Select(Function(r) r("UserCode") & "|" & r("UserCodeReport")))
+        Assert.Equal({"12000|6", "3001|7", "2001|10"}, Rows().Select(Function(r) r("UserCode") & "|" & r("UserCodeReport")))
     End Sub
 
     <Fact>
@@ -79,5 +80,8 @@ Public Class RuleTests
                       "6/1/0/2||足場|m2|1200|1|6|"},
                      Rows().Select(Function(r) Shown(r, "Level0", "hName", "Unit", "Quantity", "UserCode", "UserCodeReport", "Remarks")))
         Assert.Equal(100, percents.Last())
+
+        IO.File.WriteAllText(sPath, "4,1,1,1,0,0,建築工事,,,,,,式,1,0,0,0,0,0,0,0," & vbCrLf & "4,1,2,1,0,0,""足場""枠組,,,,,,式,1,0,0,0,0,0,0,0," & vbCrLf)
+        Assert.NotEqual(0, Reporter.CsvToMdb(sPath, WorkDb, "1010013", 0, Nothing))
     End Sub
 End Class
