@@ -114,7 +114,7 @@ Public Class EstimateSheetImporter
 			For lRow = 0 To .Rows.Count - 1
 				For lCol = 0 To .Columns.Count - 1
 					myTextdata = ThatsNull(.Item(lRow, lCol).Text)
-					If myTextdata.IndexOf("_x000D_") > 0 Then
+					If myTextdata.IndexOf("_x000D_") > -1 Then
 						.Item(lRow, lCol).Value = Replace(myTextdata, "_x000D_", " ")
 					End If
 				Next
@@ -136,7 +136,7 @@ Public Class EstimateSheetImporter
 			Loop
 			
 			' 工事種類の取得
-			Do While (lKaisou < lRecCnt - 1)
+			Do While (lKaisou < lRecCnt)
 				If .Item(lKaisou, 0).Text = "直接工事費" Then
 					Exit Do
 				End If

@@ -126,6 +126,7 @@ Public Class ExcelDbImporter
 
     Private Function XlsToMdbKousyu(ByRef xlsSheet As C1.C1Excel.XLSheet, ByVal lSheetRow As Long, ByVal lPageNo As Long, _
                                 ByRef lLineNo As Long, ByRef bEndKousyu As Boolean) As Long
+        On Error Resume Next
         Dim j As genumCol
         Dim lShitei As Long, sTemp As String
         Dim sVal(40) As String

@@ -116,8 +116,8 @@ Public Class ExcelToMdbImporter
         Dim i, lSheetNumber, k As Integer
 
         If sSheetName.Length = 0 Then Exit Function
-        ' IndexOf > 0 skips the sheet only when "一覧" is not at the start of the name.
-        If sSheetName.IndexOf("一覧") > 0 Then Exit Function
+        ' A sheet whose name holds "一覧" anywhere is skipped.
+        If sSheetName.IndexOf("一覧") > -1 Then Exit Function
 
         ' The sheet is matched by exact name. If nothing matches, the loop leaves lSheetNumber
         ' equal to Sheets.Count.
@@ -330,13 +330,11 @@ Public Class ExcelToMdbImporter
         Dim maxRow As Integer = clsXls1.Rows.Count
 
         ' Numbering carries on after rows left by earlier sheets. The -1 rows from
-        ' XlsToMdbInitType make MAX return -1 on a fresh table, and that maps to 1. The header
-        ' branch adds one more before it first writes.
+        ' XlsToMdbInitType make MAX return -1 on a fresh table, and that maps to 0. The header
+        ' branch adds one before it first writes, so the first ReportNo is 1.
         lHyoshiNo = CInt(Database.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ThatsNullNum(genumReport.eMeisai).ToString))
         If lHyoshiNo <= 0 Then
-            lHyoshiNo = 1
-        Else
-            lHyoshiNo = lHyoshiNo + 1
+            lHyoshiNo = 0
         End If
 
         lPageNo = lSheetNumber
@@ -365,7 +363,7 @@ Public Class ExcelToMdbImporter
                     sCd(18) = "0" : sCd(19) = "0" : sCd(27) = "0" : sCd(28) = "0" : sCd(29) = "0" : sCd(30) = "0" : sCd(31) = "0" : sCd(32) = "0" : sCd(33) = "0"
                     sCd(34) = genumReport.eMeisai
                     sCd(24) = Trim(.Item(k + 2, 0).Text)         '名称・摘要
-                    s1 = ThatsNull(.Item(k + 2, 6).Text)
+                    s1 = Trim(ThatsNull(.Item(k + 2, 6).Text))
                     ' Runs of spaces are collapsed so that Split gives one token per word. The
                     ' unit is taken as the second token.
                     Do While s1.IndexOf("  ") > 0
@@ -502,9 +500,7 @@ Public Class ExcelToMdbImporter
 
         lHyoshiNo = CInt(Database.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ThatsNullNum(eReport).ToString))
         If lHyoshiNo <= 0 Then
-            lHyoshiNo = 1
-        Else
-            lHyoshiNo = lHyoshiNo + 1
+            lHyoshiNo = 0
         End If
 
         lPageNo = lSheetNumber
@@ -537,7 +533,7 @@ Public Class ExcelToMdbImporter
                         End If
                     End If
                     sCd(25) = Buffer
-                    s1 = ThatsNull(.Item(k + 2, 6).Text)
+                    s1 = Trim(ThatsNull(.Item(k + 2, 6).Text))
                     Do While s1.IndexOf("  ") > 0
                         s1 = Replace(s1, "  ", " ")
                     Loop

@@ -89,7 +89,7 @@ Public Class SheetConverter
         ' of earlier calls. Example: with 4 sheets, the second call runs from 25 to 50.
         lSheetCount = Int(100 / xlsBook.Sheets.Count) * mlCalcSheetCount
 
-        If mlCalcSheetCount = xlsBook.Sheets.Count Then
+        If mlCalcSheetCount + 1 = xlsBook.Sheets.Count Then
             lMsgEnd = 100
         Else
             lMsgEnd = Int(100 / xlsBook.Sheets.Count) * (mlCalcSheetCount + 1)

@@ -90,9 +90,9 @@ Public Class WorkbookImporter
 
         ' The progress bar is split into equal bands, one per sheet, chosen by how many sheets
         ' this instance has already read. For example, with 3 sheets the second call reports from
-        ' 33 to 66, and the sheet read when the count equals the sheet count ends at 100.
+        ' 33 to 66, and the last sheet ends at 100.
         lMsgStartEachSheet = Int(100 / xlsBook.Sheets.Count) * mlCalcSheetCount
-        If mlCalcSheetCount = xlsBook.Sheets.Count Then
+        If mlCalcSheetCount + 1 = xlsBook.Sheets.Count Then
             lMsgEndEachSheet = 100
         Else
             lMsgEndEachSheet = Int(100 / xlsBook.Sheets.Count) * (mlCalcSheetCount + 1)

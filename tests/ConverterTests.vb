@@ -32,8 +32,8 @@ Public Class ConverterTests
                       "4/1/2/0||躯体工事|||||式|0|0|0",
                       "4/1/3/0|||土工事||||式|0|0|0",
                       "4/1/4/0|||||根切り|機械掘削|m3|1250.5|12003|6",
-                      "5/2/0/1|||||基礎工||m2|10|1002|5",
-                      "5/2/1/1||||基礎工|型枠|普通合板|m2|25|3001|7"}, Written())
+                      "5/1/0/1|||||基礎工||m2|10|1002|5",
+                      "5/1/1/1||||基礎工|型枠|普通合板|m2|25|3001|7"}, Written())
         Assert.Equal({"1", ""}, Rows("ReportId=4 AND LineNo<3").Select(Function(r) System.Convert.ToString(r("BodyDelimiter"))))
     End Sub
 

@@ -20,7 +20,7 @@ Public Class RuleTests
 
         Assert.Equal(0, Convert(book, "items.xlsx", "9082191"))
 
-        Assert.Equal({"5/2/0/0|1002", "5/2/1/0|型枠", "5/2/2/0|鉄筋", "5/3/0/0|1003", "5/3/1/0|砕石"},
+        Assert.Equal({"5/1/0/0|1002", "5/1/1/0|型枠", "5/1/2/0|鉄筋", "5/2/0/0|1003", "5/2/1/0|砕石"},
                      Rows().Select(Function(r) Key(r) & "|" & If(r("LineNo") = 0, r("UserCode"), r("hName"))))
     End Sub
 
