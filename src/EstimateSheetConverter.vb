@@ -107,7 +107,6 @@ Public Class EstimateSheetConverter
         Dim lLineCount As Integer
         Dim uHyoshi(40) As String
         Dim vWork1() As String
-        Dim sHinmei As String
         Dim sSuryo As Decimal
         Dim sWork2 As String
         Dim lCount As Integer
@@ -124,7 +123,6 @@ Public Class EstimateSheetConverter
             lLineCount = 1
             lWork2 = 1
             lRow = 0
-            sHinmei = ""
             sSuryo = 1
             lFindMeisai = False
 
@@ -303,7 +301,6 @@ Public Class EstimateSheetConverter
             If lDaikaNo = -1 Then lDaikaNo = 0
 
             lFindMeisai = False
-            Dim lflg As Boolean = True
 
             For lRow = 0 To lCount Step 43
                 If InStr(.Item(lRow + 2, 2).Text, "代価表") <> 0 Then

@@ -113,7 +113,7 @@ Public Class ExcelToMdbImporter
         '********************************************************************************
         On Error Resume Next
 
-        Dim i, lSheetNumber, k As Integer
+        Dim lSheetNumber, k As Integer
 
         If sSheetName.Length = 0 Then Exit Function
         ' A sheet whose name holds "一覧" anywhere is skipped.
@@ -174,8 +174,8 @@ Public Class ExcelToMdbImporter
         '********************************************************************************
         On Error Resume Next
 
-        Dim i, k, n, l, o, pos, m, lLineNo, lHyoshiNo As Integer
-        Dim sCd(40), snum, s, s1, s2 As String
+        Dim i, k, l, m, lLineNo, lHyoshiNo As Integer
+        Dim sCd(40), s, s1 As String
         Dim clsXls1 As XLSheet
         Dim blnBodyDelimiter As Boolean
 
@@ -319,9 +319,9 @@ Public Class ExcelToMdbImporter
         '********************************************************************************
         On Error Resume Next
 
-        Dim snum, s, s3 As String
-        Dim j, k, n, l, lHyoshiNo, lLineNo, lPageNo As Integer
-        Dim sCd(40), arrHyoshi() As String
+        Dim s As String
+        Dim k, l, lHyoshiNo, lLineNo, lPageNo As Integer
+        Dim sCd(40) As String
         Dim s1, s2(), sMeisaiKey As String
         Dim clsXls1 As XLSheet
         Dim Kind As genumCol
@@ -488,9 +488,9 @@ Public Class ExcelToMdbImporter
         '********************************************************************************
         On Error Resume Next
 
-        Dim snum, s As String
-        Dim j, k, n, l, lHyoshiNo, lLineNo, lPageNo As Integer
-        Dim sCd(40), s1, s2(), arrHyoshi(), sMeisaiKey As String
+        Dim s As String
+        Dim k, lHyoshiNo, lLineNo, lPageNo As Integer
+        Dim sCd(40), s1, s2(), sMeisaiKey As String
         Dim clsXls1 As XLSheet
         Dim Kind As genumCol
         Dim Buffer As String
@@ -643,7 +643,7 @@ Public Class ExcelToMdbImporter
     ''' </summary>
     Private Function GetValNumber(s As String) As String
         Dim i, j As Integer
-        Dim as0(), snum, s3() As String
+        Dim as0() As String
 
         'A0030-0001
         as0 = Split(s, "-")

@@ -2,8 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports C1.C1Excel
-Imports C1.Win.C1FlexGrid
-Imports VB = Microsoft.VisualBasic
 
 Public Class WorkbookImporter
     Private mlCalcSheetCount As Integer
