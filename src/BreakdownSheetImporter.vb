@@ -201,7 +201,7 @@ Public Class BreakdownSheetImporter
 						Call Database.AddData("ReportNo", 1)
 						Call Database.AddData("LineNo", lLine)
 						Call Database.AddData("PageNo", lPage)
-						For iCol = genumCol.eMusi To 39
+						For iCol = genumCol.eMusi To genumCol.eLast
 							If iCol <> genumCol.eUnit Then
 								Call Database.AddData(gsColName(iCol), DeleteDoubleSpace(Trim(sRec(iCol))))
 							Else

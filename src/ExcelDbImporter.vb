@@ -260,7 +260,7 @@ Public Class ExcelDbImporter
                     Database.AddData("LineNo", lLineNo)
                     Database.AddData("PageNo", lPageNo)
 
-                    For j = genumCol.eMusi To CType(39, genumCol)
+                    For j = genumCol.eMusi To genumCol.eLast
                         ' eUnit skips Trim and DeleteDoubleSpace, so the unit, including the
                         ' full-width placeholder, is stored as built.
                         If j = genumCol.eUnit Then
@@ -363,7 +363,7 @@ Public Class ExcelDbImporter
                 Database.AddData("LineNo", 0)
                 Database.AddData("PageNo", lPageNo)
 
-                For j = genumCol.eMusi To CType(39, genumCol)
+                For j = genumCol.eMusi To genumCol.eLast
                     If j = genumCol.eUnit Then
                         Database.AddData(gsColName(j), sVal(j))
                     Else
@@ -447,7 +447,7 @@ Public Class ExcelDbImporter
                     Database.AddData("LineNo", lLineNo)
                     Database.AddData("PageNo", lPageNo)
 
-                    For j = genumCol.eMusi To CType(39, genumCol)
+                    For j = genumCol.eMusi To genumCol.eLast
                         If j = genumCol.eUnit Then
                             Database.AddData(gsColName(j), sVal(j))
                         Else
@@ -588,7 +588,7 @@ Public Class ExcelDbImporter
                 Database.AddData("LineNo", 0)
                 Database.AddData("PageNo", lPageNo)
 
-                For j = genumCol.eMusi To CType(39, genumCol)
+                For j = genumCol.eMusi To genumCol.eLast
                     If j = genumCol.eUnit Then
                         Database.AddData(gsColName(j), sVal(j))
                     Else
@@ -665,7 +665,7 @@ Public Class ExcelDbImporter
                     Database.AddData("LineNo", lLineNo)
                     Database.AddData("PageNo", lPageNo)
 
-                    For j = genumCol.eMusi To CType(39, genumCol)
+                    For j = genumCol.eMusi To genumCol.eLast
                         If j = genumCol.eUnit Then
                             Database.AddData(gsColName(j), sVal(j))
                         Else

@@ -202,7 +202,7 @@ Public Class ExcelToMdbImporter
             lHyoshiNo = 1
             ' Line numbers for report id 4 carry on from rows already stored. An empty table
             ' starts at 1.
-            lLineNo = Database.ExecuteScalarNum("SELECT MAX(LineNo) FROM PdfStreamHead WHERE ReportId=" & 4)
+            lLineNo = Database.ExecuteScalarNum("SELECT MAX(LineNo) FROM PdfStreamHead WHERE ReportId=" & genumReport.eUtiwake)
             lLineNo = lLineNo + 1
             If lLineNo <= 0 Then lLineNo = 1
             k = 3
@@ -269,10 +269,10 @@ Public Class ExcelToMdbImporter
                 Database.AddData("ReportNo", lHyoshiNo)
                 Database.AddData("LineNo", lLineNo)
                 Database.AddData("PageNo", lSheetNumber)
-                For l = 18 To 39
+                For l = genumCol.eMusi To genumCol.eLast
                     ' The unit column is stored as read, without the Trim and double-space removal
                     ' the other columns get.
-                    If l = 26 Then
+                    If l = genumCol.eUnit Then
                         Database.AddData(gsColName(l), sCd(l))
                     Else
                         Database.AddData(gsColName(l), DeleteDoubleSpace(Trim(sCd(l))))
@@ -390,7 +390,7 @@ Public Class ExcelToMdbImporter
                         Database.AddData("ReportNo", lHyoshiNo)
                         Database.AddData("LineNo", 0)
                         Database.AddData("PageNo", lPageNo)
-                        For Kind = genumCol.eMusi To 39
+                        For Kind = genumCol.eMusi To genumCol.eLast
                             If Kind = genumCol.eUnit Then
                                 Database.AddData(gsColName(Kind), sCd(Kind))
                             Else
@@ -448,8 +448,8 @@ Public Class ExcelToMdbImporter
                 Database.AddData("ReportNo", lHyoshiNo)
                 Database.AddData("LineNo", lLineNo)
                 Database.AddData("PageNo", lPageNo)
-                For l = 18 To 39
-                    If l = 26 Then
+                For l = genumCol.eMusi To genumCol.eLast
+                    If l = genumCol.eUnit Then
                         Database.AddData(gsColName(l), sCd(l))
                     Else
                         Database.AddData(gsColName(l), DeleteDoubleSpace(Trim(sCd(l))))
@@ -553,7 +553,7 @@ Public Class ExcelToMdbImporter
                         Database.AddData("ReportNo", lHyoshiNo)
                         Database.AddData("LineNo", 0)
                         Database.AddData("PageNo", lPageNo)
-                        For Kind = genumCol.eMusi To 39
+                        For Kind = genumCol.eMusi To genumCol.eLast
                             If Kind = genumCol.eUnit Then
                                 Database.AddData(gsColName(Kind), sCd(Kind))
                             Else
@@ -607,7 +607,7 @@ Public Class ExcelToMdbImporter
                 Database.AddData("ReportNo", lHyoshiNo)
                 Database.AddData("LineNo", lLineNo)
                 Database.AddData("PageNo", lPageNo)
-                For Kind = genumCol.eMusi To 39
+                For Kind = genumCol.eMusi To genumCol.eLast
                     If Kind = genumCol.eUnit Then
                         Database.AddData(gsColName(Kind), sCd(Kind))
                     Else

@@ -248,7 +248,7 @@ Public Class ProgressReporter
 
                     ' Entries with a report id below 4 are ignored.
                     Select Case ThatsNullNum(sPos(0))
-                        Case 4
+                        Case genumReport.eUtiwake
                             '//一度内訳番号と項目Noで削除した後、再度登録するように変更する、内訳毎に行を追加しようとすると
                             '//新しい内訳番号を作成する必要がある、
                             sPos1 = Split(sPos(1), ".")
@@ -263,7 +263,7 @@ Public Class ProgressReporter
                                                    ") AND (LineNo>=" & ThatsNullNum(sPos1(1)) & _
                                                    " AND LineNo <=" & ThatsNullNum(sPos2(1)) & _
                                                    ");")
-                        Case Is > 4
+                        Case Is > genumReport.eUtiwake
                             If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                                 ' Here the entry is report id, UserCode and PageNo. The whole page
                                 ' of the matching ReportNo is deleted.
@@ -406,8 +406,8 @@ Public Class ProgressReporter
 
         ' Row 0 holds the display name. Row 1 holds a comma-separated pair, e.g. "第,号明細書" for text
         ' before and after the number. A plain "," means both parts are empty.
-        ReDim sDocumentName(1, 11)
-        For i = 0 To 11
+        ReDim sDocumentName(1, genumReport.eOther)
+        For i = 0 To genumReport.eOther
             Select Case i
                 Case genumReport.eInfo : s = "情報" : t = ","
                 Case genumReport.eCover : s = "表紙" : t = ","

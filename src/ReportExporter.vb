@@ -236,7 +236,7 @@ Public Class ReportExporter
                     Database.AddData("LineNo", lLineNo)
                     Database.AddData("PageNo", lPageNo)
 
-                    For lColIndex = genumCol.eMusi To 39
+                    For lColIndex = genumCol.eMusi To genumCol.eLast
                         ' The unit is passed as is, without Trim or DeleteDoubleSpace, so the
                         ' full-width placeholder is not trimmed away.
                         If lColIndex = genumCol.eUnit Then
@@ -392,7 +392,7 @@ Public Class ReportExporter
                         Database.AddData("LineNo", 0)
                         Database.AddData("PageNo", lPageNo)
 
-                        For lColIndex = genumCol.eMusi To 39
+                        For lColIndex = genumCol.eMusi To genumCol.eLast
                             If lColIndex = genumCol.eUnit Then
                                 Database.AddData(gsColName(lColIndex), sCols(lColIndex))
                             Else
@@ -472,7 +472,7 @@ Public Class ReportExporter
                     Database.AddData("LineNo", lLineNo)
                     Database.AddData("PageNo", lPageNo)
 
-                    For lColIndex = genumCol.eMusi To 39
+                    For lColIndex = genumCol.eMusi To genumCol.eLast
                         If lColIndex = genumCol.eUnit Then
                             Database.AddData(gsColName(lColIndex), sCols(lColIndex))
                         Else

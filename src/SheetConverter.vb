@@ -460,7 +460,7 @@ Public Class SheetConverter
             ' Numbering continues after the highest ReportNo already stored for report id 7, so
             ' several unit-price sheets share one sequence. A maximum of -1, the ReportNo of the
             ' XlsToMdbInitType rows, counts as none, and numbering starts at 1.
-            lParentRow = CInt(Database.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & 7))
+            lParentRow = CInt(Database.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & genumReport.eDaika2))
             If lParentRow = -1 Then lParentRow = 0
 
             While (lRow < mlPageTotal)
