@@ -186,7 +186,7 @@ Public Class BreakdownSheetImporter
 						sRec(27) = ThatsNullNum(.Item(lKaisou, 3).Text)
 						l0400kCnt = l0400kCnt + 1
 						sRec(33) = CStr(l0400kCnt)
-						sRec(34) = CStr(6)
+						sRec(34) = "6"
 					End If
 					
 					If lLevel >= 0 And lLevel <= 4 Then
@@ -205,7 +205,7 @@ Public Class BreakdownSheetImporter
 							If iCol <> genumCol.eUnit Then
 								Call Database.AddData(gsColName(iCol), DeleteDoubleSpace(Trim(sRec(iCol))))
 							Else
-								Call Database.AddData(gsColName(iCol), CStr(sRec(iCol)))
+								Call Database.AddData(gsColName(iCol), sRec(iCol))
 							End If
 						Next 
 						Call Database.AddUpdate()

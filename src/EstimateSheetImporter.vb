@@ -204,7 +204,7 @@ Public Class EstimateSheetImporter
 					sRec(26) = DeleteDoubleSpace(.Item(lKaisou, 8).Text)
 					' An empty unit is stored as one full-width space. The unit column is written
 					' without Trim or DeleteDoubleSpace, so the placeholder stays.
-					If Len(CStr(sRec(26))) = 0 Then
+					If Len(sRec(26)) = 0 Then
 						sRec(26) = "　"
 					End If
 					sRec(27) = GetNumericString(.Item(lKaisou, 7).Text)
@@ -215,7 +215,7 @@ Public Class EstimateSheetImporter
 					' field 33 straight across headings.
 					l0400kCnt = l0400kCnt + 1
 					sRec(33) = CStr(l0400kCnt)
-					sRec(34) = CStr(6)
+					sRec(34) = "6"
 				End If
 				
 				' Rows at level -1 are not written, but lLine still advances below, which leaves a
@@ -230,7 +230,7 @@ Public Class EstimateSheetImporter
 						If iCol <> genumCol.eUnit Then
 							Call Database.AddData(gsColName(iCol), DeleteDoubleSpace(Trim(sRec(iCol))))
 						Else
-							Call Database.AddData(gsColName(iCol), CStr(sRec(iCol)))
+							Call Database.AddData(gsColName(iCol), sRec(iCol))
 						End If
 					Next 
 					Call Database.AddUpdate()

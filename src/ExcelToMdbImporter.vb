@@ -332,7 +332,7 @@ Public Class ExcelToMdbImporter
         ' Numbering carries on after rows left by earlier sheets. The -1 rows from
         ' XlsToMdbInitType make MAX return -1 on a fresh table, and that maps to 0. The header
         ' branch adds one before it first writes, so the first ReportNo is 1.
-        lHyoshiNo = CInt(Database.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ThatsNullNum(genumReport.eMeisai).ToString))
+        lHyoshiNo = CInt(Database.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & genumReport.eMeisai))
         If lHyoshiNo <= 0 Then
             lHyoshiNo = 0
         End If
@@ -498,7 +498,7 @@ Public Class ExcelToMdbImporter
         clsXls1 = xlsBook.Sheets(sSheetName)
         Dim maxRow As Integer = clsXls1.Rows.Count
 
-        lHyoshiNo = CInt(Database.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ThatsNullNum(eReport).ToString))
+        lHyoshiNo = CInt(Database.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & eReport))
         If lHyoshiNo <= 0 Then
             lHyoshiNo = 0
         End If

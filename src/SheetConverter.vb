@@ -250,7 +250,6 @@ Public Class SheetConverter
         Dim lRecPage As Integer
         Dim sData() As String
         Dim sCode As String
-        Dim sNumInText As String
         Dim i As Integer
         Dim lNumInText As Integer
 
@@ -346,8 +345,7 @@ Public Class SheetConverter
                 ' Column 21 of the second row holds the reference kind and column 19 its number.
                 Select Case Trim(.Item(lRow + 1, 21).Text)
                     Case "号内訳書"
-                        sNumInText = GetNumInText(.Item(lRow + 1, 19).Text)
-                        sData(33) = sNumInText
+                        sData(33) = GetNumInText(.Item(lRow + 1, 19).Text)
                         sData(34) = 6
                     Case "号代価表"
                         ' The code is split on "-" and packed into one number. The last part
@@ -359,7 +357,7 @@ Public Class SheetConverter
                         lNumInText = 0
                         For i = UBound(sSplitStr) To 0 Step -1
                             If IsNumeric(sSplitStr(i)) Then
-                                lNumInText = lNumInText + CDbl(ThatsNullNum(sSplitStr(i))) * (100 ^ Math.Abs(i - UBound(sSplitStr)))
+                                lNumInText = lNumInText + ThatsNullNum(sSplitStr(i)) * (100 ^ Math.Abs(i - UBound(sSplitStr)))
                             Else
                                 Select Case sSplitStr(i)
                                     Case "A"
@@ -431,7 +429,6 @@ Public Class SheetConverter
 
         Dim sData() As String
         Dim sCode As String
-        Dim sNumInText As String
         Dim i As Integer
         Dim lNumInText As Integer
 
@@ -495,7 +492,7 @@ Public Class SheetConverter
                     lNumInText = 0
                     For i = UBound(sSplitStr) To 0 Step -1
                         If IsNumeric(sSplitStr(i)) Then
-                            lNumInText = lNumInText + CDbl(ThatsNullNum(sSplitStr(i))) * (100 ^ Math.Abs(i - UBound(sSplitStr)))
+                            lNumInText = lNumInText + ThatsNullNum(sSplitStr(i)) * (100 ^ Math.Abs(i - UBound(sSplitStr)))
                         Else
                             Select Case sSplitStr(i)
                                 Case "A"
@@ -557,15 +554,14 @@ Public Class SheetConverter
 
                 Select Case Trim(.Item(lRow + 1, 21).Text)
                     Case "号内訳書"
-                        sNumInText = GetNumInText(.Item(lRow + 1, 19).Text)
-                        sData(33) = sNumInText
+                        sData(33) = GetNumInText(.Item(lRow + 1, 19).Text)
                         sData(34) = 6
                     Case "号代価表"
                         sSplitStr = Split(Trim(.Item(lRow + 1, 19).Text), "-")
                         lNumInText = 0
                         For i = UBound(sSplitStr) To 0 Step -1
                             If IsNumeric(sSplitStr(i)) Then
-                                lNumInText = lNumInText + CDbl(ThatsNullNum(sSplitStr(i))) * (100 ^ Math.Abs(i - UBound(sSplitStr)))
+                                lNumInText = lNumInText + ThatsNullNum(sSplitStr(i)) * (100 ^ Math.Abs(i - UBound(sSplitStr)))
                             Else
                                 Select Case sSplitStr(i)
                                     Case "A"
