@@ -176,14 +176,14 @@ Public Class ExcelToMdbImporter
 
         Dim i, k, l, m, lLineNo, lHyoshiNo As Integer
         Dim sCd(40), s, s1 As String
-        Dim clsXls1 As XLSheet
+        Dim xlsSheet As XLSheet
         Dim blnBodyDelimiter As Boolean
 
-        clsXls1 = xlsBook.Sheets(sSheetName)
+        xlsSheet = xlsBook.Sheets(sSheetName)
 
         i = 0
-        Dim maxRow As Integer = clsXls1.Rows.Count
-        With clsXls1
+        Dim maxRow As Integer = xlsSheet.Rows.Count
+        With xlsSheet
             m = 0
             For k = 0 To maxRow - 1
                 s1 = .Item(k, 0).Text
@@ -300,7 +300,7 @@ Public Class ExcelToMdbImporter
             Loop
         End With
 
-        clsXls1 = Nothing
+        xlsSheet = Nothing
 
         ' Errors are resumed, so a failed cell read or database call does not stop the loop. This
         ' returns the number of the last error raised, or 0.
@@ -323,11 +323,11 @@ Public Class ExcelToMdbImporter
         Dim k, l, lHyoshiNo, lLineNo, lPageNo As Integer
         Dim sCd(40) As String
         Dim s1, s2(), sMeisaiKey As String
-        Dim clsXls1 As XLSheet
+        Dim xlsSheet As XLSheet
         Dim Kind As genumCol
 
-        clsXls1 = xlsBook.Sheets(sSheetName)
-        Dim maxRow As Integer = clsXls1.Rows.Count
+        xlsSheet = xlsBook.Sheets(sSheetName)
+        Dim maxRow As Integer = xlsSheet.Rows.Count
 
         ' Numbering carries on after rows left by earlier sheets. The -1 rows from
         ' XlsToMdbInitType make MAX return -1 on a fresh table, and that maps to 0. The header
@@ -340,7 +340,7 @@ Public Class ExcelToMdbImporter
         lPageNo = lSheetNumber
         lLineNo = 1
 
-        With clsXls1
+        With xlsSheet
             k = 0
             sMeisaiKey = ""
 
@@ -470,7 +470,7 @@ Public Class ExcelToMdbImporter
             Loop
         End With
 
-        clsXls1 = Nothing
+        xlsSheet = Nothing
 
         XlsToMdbMeisai = Err.Number
 
@@ -491,12 +491,12 @@ Public Class ExcelToMdbImporter
         Dim s As String
         Dim k, lHyoshiNo, lLineNo, lPageNo As Integer
         Dim sCd(40), s1, s2(), sMeisaiKey As String
-        Dim clsXls1 As XLSheet
+        Dim xlsSheet As XLSheet
         Dim Kind As genumCol
         Dim Buffer As String
 
-        clsXls1 = xlsBook.Sheets(sSheetName)
-        Dim maxRow As Integer = clsXls1.Rows.Count
+        xlsSheet = xlsBook.Sheets(sSheetName)
+        Dim maxRow As Integer = xlsSheet.Rows.Count
 
         lHyoshiNo = CInt(Database.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & eReport))
         If lHyoshiNo <= 0 Then
@@ -506,7 +506,7 @@ Public Class ExcelToMdbImporter
         lPageNo = lSheetNumber
         lLineNo = 1
 
-        With clsXls1
+        With xlsSheet
             k = 0
             sMeisaiKey = ""
 
@@ -627,7 +627,7 @@ Public Class ExcelToMdbImporter
             Loop
         End With
 
-        clsXls1 = Nothing
+        xlsSheet = Nothing
 
         XlsToMdbDaika = Err.Number
 

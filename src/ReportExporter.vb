@@ -292,7 +292,7 @@ Public Class ReportExporter
         Dim lRow As Integer             'エクセルワークの行
         Dim lRowCount As Integer        '最終行までの行数
         Dim sTmp As String
-        Dim sMusi As String
+        Dim sLastCode As String
         Dim sCols(40) As String         '１行(１レコード分)の全項目
         Dim xlsSheet As C1.C1Excel.XLSheet
 
@@ -307,7 +307,7 @@ Public Class ReportExporter
             lPageNo = 0                         'ページ番号初期値
             lLineNo = 1                         '行番号初期値
             lRow = 0
-            sMusi = ""
+            sLastCode = ""
             lReportNo = 0
 
             Do Until lRow >= lRowCount - 1
@@ -374,10 +374,10 @@ Public Class ReportExporter
                     sCols(26) = .Item(lRow + 1, 35).Text
                     If Len(sCols(26)) = 0 Then sCols(26) = "　"
 
-                    ' sMusi starts empty and sCols(33) is at least "0", so the first page always
+                    ' sLastCode starts empty and sCols(33) is at least "0", so the first page always
                     ' writes a header. Later pages with the same drawing number continue the same
                     ' report and only advance the page number.
-                    If sMusi = sCols(33) Then
+                    If sLastCode = sCols(33) Then
                         lPageNo = lPageNo + 1  'ページ番号
                     Else
                         lPageNo = lPageNo + 1  'ページ番号
@@ -402,7 +402,7 @@ Public Class ReportExporter
 
                         Database.AddUpdate()
 
-                        sMusi = sCols(33)
+                        sLastCode = sCols(33)
                     End If
 
                     ' This skips the header block. The same pass then goes on to read the first

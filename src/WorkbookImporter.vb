@@ -78,7 +78,7 @@ Public Class WorkbookImporter
         ' error is shown and cleared once at the end.
         On Error Resume Next
 
-        Dim lMsgStart As Integer
+        Dim lRet As Integer
         Dim lMsgStartEachSheet As Integer
         Dim lMsgEndEachSheet As Integer
 
@@ -99,18 +99,18 @@ Public Class WorkbookImporter
 
         Select Case sSheetName
             Case "費目"
-                lMsgStart = XlsToMdbKeihi(xlsBook, "経費計算書を読込中...", "3/4", lMsgStartEachSheet, lMsgEndEachSheet)
+                lRet = XlsToMdbKeihi(xlsBook, "経費計算書を読込中...", "3/4", lMsgStartEachSheet, lMsgEndEachSheet)
             Case Else
                 ' Sheets other than "費目" are identified by the title in row 1, column 9. A price
                 ' table title may sit one row lower.
                 Select Case Replace(xlsBook.Sheets(sSheetName)(1, 9).Text, " ", "")
                     Case "内訳書"
-                        lMsgStart = XlsToMdbUtiwake(xlsBook, sSheetName, "内訳書を読込中...", "3/4", lMsgStartEachSheet, lMsgEndEachSheet)
+                        lRet = XlsToMdbUtiwake(xlsBook, sSheetName, "内訳書を読込中...", "3/4", lMsgStartEachSheet, lMsgEndEachSheet)
                     Case "代価表"
-                        lMsgStart = XlsToMdbDaika(xlsBook, sSheetName, "代価表を読込中...", "3/4", lMsgStartEachSheet, lMsgEndEachSheet)
+                        lRet = XlsToMdbDaika(xlsBook, sSheetName, "代価表を読込中...", "3/4", lMsgStartEachSheet, lMsgEndEachSheet)
                     Case Else
                         If Replace(xlsBook.Sheets(sSheetName)(2, 9).Text, " ", "") = "代価表" Then
-                            lMsgStart = XlsToMdbDaika(xlsBook, sSheetName, "代価表を読込中...", "3/4", lMsgStartEachSheet, lMsgEndEachSheet)
+                            lRet = XlsToMdbDaika(xlsBook, sSheetName, "代価表を読込中...", "3/4", lMsgStartEachSheet, lMsgEndEachSheet)
                         End If
                 End Select
         End Select
@@ -119,7 +119,7 @@ Public Class WorkbookImporter
         SetMdbStreamHeadUpperStand(genumReport.eDaika1)
         SetMdbStreamHeadUpperStand(genumReport.eDaika2)
 
-        XlsToMdb = lMsgStart
+        XlsToMdb = lRet
 
         If Err.Number Then Call ShowError()
         If Err.Number Then Err.Clear()
@@ -251,7 +251,7 @@ Public Class WorkbookImporter
         Dim lLineNo As Integer
         Dim vData(40) As String
 
-        Dim nousyo As Integer
+        Dim lPart As Integer
         Dim daihyou As Integer
         Dim lDaikaCode As Integer
 
@@ -380,16 +380,16 @@ Public Class WorkbookImporter
                     sTmpKikaku = Mid(sTmpKikaku, 2, InStr(sTmpKikaku, "号") - 2) ' 2013/01/09
                     vDaihyou = Split(sTmpKikaku, "-")
                     lDaikaCode = 0
-                    For nousyo = UBound(vDaihyou) To 0 Step -1
-                        If IsNumeric(vDaihyou(nousyo)) Then
+                    For lPart = UBound(vDaihyou) To 0 Step -1
+                        If IsNumeric(vDaihyou(lPart)) Then
                             ' Each dash-separated part of the code is weighted by 1000 to the
                             ' power of its distance from the right. A numeric part adds its value,
                             ' and a letter part adds its character code minus 65 plus 100, so "A"
                             ' gives 100. For example, "3-2" gives 3*1000+2 = 3002 and "1-A" gives
                             ' 1*1000+100 = 1100.
-                            lDaikaCode = lDaikaCode + (ThatsNullNum(vDaihyou(nousyo)) * (1000 ^ Math.Abs(nousyo - UBound(vDaihyou))))
+                            lDaikaCode = lDaikaCode + (ThatsNullNum(vDaihyou(lPart)) * (1000 ^ Math.Abs(lPart - UBound(vDaihyou))))
                         Else
-                            lDaikaCode = lDaikaCode + ((Asc(UCase(vDaihyou(nousyo))) - 65 + 100) * (1000 ^ Math.Abs(nousyo - UBound(vDaihyou))))
+                            lDaikaCode = lDaikaCode + ((Asc(UCase(vDaihyou(lPart))) - 65 + 100) * (1000 ^ Math.Abs(lPart - UBound(vDaihyou))))
                         End If
                     Next
 
@@ -435,7 +435,7 @@ Public Class WorkbookImporter
         Dim vData(40) As String
         Dim blnFlg As Boolean
 
-        Dim nousyo As Integer
+        Dim lPart As Integer
         Dim daihyou As Integer
         Dim lDaikaCode As Integer
 
@@ -504,11 +504,11 @@ Public Class WorkbookImporter
                     '代価CD算出処理    2013/01/18
                     vDaihyou = Split(sTmpKikaku, "-")
                     lDaikaCode = 0
-                    For nousyo = UBound(vDaihyou) To 0 Step -1
-                        If IsNumeric(vDaihyou(nousyo)) Then
-                            lDaikaCode = lDaikaCode + (ThatsNullNum(vDaihyou(nousyo)) * (1000 ^ Math.Abs(nousyo - UBound(vDaihyou))))
+                    For lPart = UBound(vDaihyou) To 0 Step -1
+                        If IsNumeric(vDaihyou(lPart)) Then
+                            lDaikaCode = lDaikaCode + (ThatsNullNum(vDaihyou(lPart)) * (1000 ^ Math.Abs(lPart - UBound(vDaihyou))))
                         Else
-                            lDaikaCode = lDaikaCode + ((Asc(UCase(vDaihyou(nousyo))) - 65 + 100) * (1000 ^ Math.Abs(nousyo - UBound(vDaihyou))))
+                            lDaikaCode = lDaikaCode + ((Asc(UCase(vDaihyou(lPart))) - 65 + 100) * (1000 ^ Math.Abs(lPart - UBound(vDaihyou))))
                         End If
                     Next
 
@@ -576,11 +576,11 @@ Public Class WorkbookImporter
                     sTmpKikaku = Mid(sTmpKikaku, 2, InStr(sTmpKikaku, "号") - 2) ' 2013/01/09
                     vDaihyou = Split(sTmpKikaku, "-")
                     lDaikaCode = 0
-                    For nousyo = UBound(vDaihyou) To 0 Step -1
-                        If IsNumeric(vDaihyou(nousyo)) Then
-                            lDaikaCode = lDaikaCode + (ThatsNullNum(vDaihyou(nousyo)) * (1000 ^ Math.Abs(nousyo - UBound(vDaihyou))))
+                    For lPart = UBound(vDaihyou) To 0 Step -1
+                        If IsNumeric(vDaihyou(lPart)) Then
+                            lDaikaCode = lDaikaCode + (ThatsNullNum(vDaihyou(lPart)) * (1000 ^ Math.Abs(lPart - UBound(vDaihyou))))
                         Else
-                            lDaikaCode = lDaikaCode + ((Asc(UCase(vDaihyou(nousyo))) - 65 + 100) * (1000 ^ Math.Abs(nousyo - UBound(vDaihyou))))
+                            lDaikaCode = lDaikaCode + ((Asc(UCase(vDaihyou(lPart))) - 65 + 100) * (1000 ^ Math.Abs(lPart - UBound(vDaihyou))))
                         End If
                     Next
 
