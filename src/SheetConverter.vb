@@ -78,7 +78,7 @@ Public Class SheetConverter
 
         Dim lMsgEnd As Integer
         Dim lRet As Integer
-        Dim lSheetCount As Integer
+        Dim lMsgStart As Integer
 
         ' Characters with code points 13221 and 8467 are rewritten as "m3" and "L" before any
         ' reader below takes text from the sheet.
@@ -87,7 +87,7 @@ Public Class SheetConverter
 
         ' Each call gets a progress band of Int(100 / sheet count) percent, placed by the number
         ' of earlier calls. Example: with 4 sheets, the second call runs from 25 to 50.
-        lSheetCount = Int(100 / xlsBook.Sheets.Count) * mlCalcSheetCount
+        lMsgStart = Int(100 / xlsBook.Sheets.Count) * mlCalcSheetCount
 
         If mlCalcSheetCount + 1 = xlsBook.Sheets.Count Then
             lMsgEnd = 100
@@ -101,11 +101,11 @@ Public Class SheetConverter
         ' Only the exact names 経費計算 and 内訳書 get their own readers. Every other sheet goes to the
         ' unit-price reader, which checks the sheet itself.
         If sSheetName = "経費計算" Then
-            lRet = Me.XlsToMdbKeihi(xlsBook, "経費計算書を読込中...", "3/4", lSheetCount, lMsgEnd)
+            lRet = Me.XlsToMdbKeihi(xlsBook, "経費計算書を読込中...", "3/4", lMsgStart, lMsgEnd)
         ElseIf sSheetName = "内訳書" Then
-            lRet = Me.XlsToMdbUtiwake(xlsBook, "内訳書を読込中...", "3/4", lSheetCount, lMsgEnd)
+            lRet = Me.XlsToMdbUtiwake(xlsBook, "内訳書を読込中...", "3/4", lMsgStart, lMsgEnd)
         Else
-            lRet = Me.XlsToMdbDaika(xlsBook, sSheetName, "代価表を読込中...", "3/4", lSheetCount, lMsgEnd)
+            lRet = Me.XlsToMdbDaika(xlsBook, sSheetName, "代価表を読込中...", "3/4", lMsgStart, lMsgEnd)
         End If
 
         XlsToMdb = lRet
@@ -120,11 +120,11 @@ Public Class SheetConverter
     Private Function XlsToMdbKeihi(ByRef xlsBook As C1XLBook, ByVal sMsg1 As String, ByVal sMsg2 As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
         On Error Resume Next
 
-        Dim mlPageTotal As Integer
+        Dim lRowCount As Integer
 
         Dim lRet As Integer
-        Dim lPrintPage As Integer
-        Dim lRecPage As Integer
+        Dim lPageNo As Integer
+        Dim lLineNo As Integer
 
         Dim sCode As String
         Dim lRow As Integer
@@ -140,11 +140,11 @@ Public Class SheetConverter
         xlsSheet = xlsBook.Sheets("経費計算")
 
         With xlsSheet
-            mlPageTotal = .Rows.Count
-            lRecPage = 1
-            lPrintPage = 1
+            lRowCount = .Rows.Count
+            lLineNo = 1
+            lPageNo = 1
             lRow = 3
-            While (lRow < mlPageTotal)
+            While (lRow < lRowCount)
 
                 ' Reading stops at the first row pair whose column 2, with half-width spaces
                 ' removed, contains 共通仮設費. That pair and everything below it are not imported.
@@ -200,8 +200,8 @@ Public Class SheetConverter
                     Database.AddNew("PdfStreamHead")
                     Database.AddData("ReportId", genumReport.eUtiwake)
                     Database.AddData("ReportNo", 1)
-                    Database.AddData("LineNo", lRecPage)
-                    Database.AddData("PageNo", lPrintPage)
+                    Database.AddData("LineNo", lLineNo)
+                    Database.AddData("PageNo", lPageNo)
                     ' The unit column is written as read. Every other column is trimmed and passed
                     ' through DeleteDoubleSpace.
                     For lCol = genumCol.eMusi To genumCol.eLast
@@ -216,10 +216,10 @@ Public Class SheetConverter
 
                 ' LineNo counts every row pair, including pairs that were not stored, so stored
                 ' lines can have gaps.
-                lRecPage = lRecPage + 1
+                lLineNo = lLineNo + 1
                 lRow = lRow + 2
                 If (lRow + 1) Mod 32 = 0 Then
-                    lPrintPage = lPrintPage + 1
+                    lPageNo = lPageNo + 1
                     lRow = lRow + 4
                 End If
 
@@ -240,14 +240,14 @@ Public Class SheetConverter
     Private Function XlsToMdbUtiwake(ByRef xlsBook As C1XLBook, ByVal sMsg1 As String, ByVal sMsg2 As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
         On Error Resume Next
 
-        Dim mlPageTotal As Integer
+        Dim lRowCount As Integer
         Dim lRet As Integer
         Dim lCol As genumCol
         Dim lRow As Integer
         Dim lParentRow As Integer
 
-        Dim lPrintPage As Integer
-        Dim lRecPage As Integer
+        Dim lLineNo As Integer
+        Dim lPageNo As Integer
         Dim sData() As String
         Dim sCode As String
         Dim i As Integer
@@ -263,18 +263,18 @@ Public Class SheetConverter
 
         xlsSheet = xlsBook.Sheets("内訳書")
         With xlsSheet
-            mlPageTotal = .Rows.Count
-            lRecPage = 1
-            lPrintPage = 1
+            lRowCount = .Rows.Count
+            lPageNo = 1
+            lLineNo = 1
             lParentRow = 0
             sCode = ""
             lRow = 0
-            While (lRow < mlPageTotal)
+            While (lRow < lRowCount)
                 ' Each 42-row page starts with a 7-row header: code in row 0 column 3, title in
                 ' row 2, quantity and unit in row 4 columns 18 and 19.
                 If lRow Mod 42 = 0 Then
                     '進捗状況の表示
-                    gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRow / mlPageTotal * (lMsgEnd - lMsgStart)) + lMsgStart)
+                    gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRow / lRowCount * (lMsgEnd - lMsgStart)) + lMsgStart)
 
                     Array.Clear(sData, 0, sData.Length)
 
@@ -298,17 +298,17 @@ Public Class SheetConverter
                     ' a new ReportNo, writes a LineNo 0 header row and restarts line numbering at
                     ' 1.
                     If sCode = sData(33) Then
-                        lRecPage = lRecPage + 1
+                        lPageNo = lPageNo + 1
                     Else
-                        lRecPage = lRecPage + 1
+                        lPageNo = lPageNo + 1
                         lParentRow = lParentRow + 1
-                        lPrintPage = 1
+                        lLineNo = 1
 
                         Database.AddNew("PdfStreamHead")
                         Database.AddData("ReportId", genumReport.eDaika1)
                         Database.AddData("ReportNo", lParentRow)
                         Database.AddData("LineNo", 0)
-                        Database.AddData("PageNo", lRecPage)
+                        Database.AddData("PageNo", lPageNo)
                         For lCol = genumCol.eMusi To genumCol.eLast
                             If lCol = genumCol.eUnit Then
                                 Database.AddData(gsColName(lCol), sData(lCol))
@@ -380,8 +380,8 @@ Public Class SheetConverter
                     Database.AddNew("PdfStreamHead")
                     Database.AddData("ReportId", genumReport.eDaika1)
                     Database.AddData("ReportNo", lParentRow)
-                    Database.AddData("LineNo", lPrintPage)
-                    Database.AddData("PageNo", lRecPage)
+                    Database.AddData("LineNo", lLineNo)
+                    Database.AddData("PageNo", lPageNo)
                     For lCol = genumCol.eMusi To genumCol.eLast
                         If lCol = genumCol.eUnit Then
                             Database.AddData(gsColName(lCol), sData(lCol))
@@ -392,15 +392,15 @@ Public Class SheetConverter
                     Database.AddUpdate()
                 End If
 
-                lPrintPage = lPrintPage + 1
+                lLineNo = lLineNo + 1
                 lRow = lRow + 2
                 ' Items sit in row pairs 7-8 through 39-40 of each 42-row page. At row 41 the
                 ' one-row step lands on row 42, where the next page header is read.
                 If lRow Mod 42 = 41 Then
-                    lRecPage = lRecPage + 1
+                    lPageNo = lPageNo + 1
                     lRow = lRow + 1
                     '進捗状況の表示
-                    gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRow / mlPageTotal * (lMsgEnd - lMsgStart)) + lMsgStart)
+                    gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRow / lRowCount * (lMsgEnd - lMsgStart)) + lMsgStart)
                 End If
             End While
         End With
@@ -416,7 +416,7 @@ Public Class SheetConverter
     Private Function XlsToMdbDaika(ByRef xlsBook As C1XLBook, ByRef sSheetName As String, ByVal sMsg1 As String, ByVal sMsg2 As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
         On Error Resume Next
 
-        Dim mlPageTotal As Integer
+        Dim lRowCount As Integer
 
         Dim lRet As Integer
         Dim lCol As genumCol
@@ -424,8 +424,8 @@ Public Class SheetConverter
         Dim lRow As Integer
         Dim lParentRow As Integer
 
-        Dim lPrintPage As Integer
-        Dim lRecPage As Integer
+        Dim lLineNo As Integer
+        Dim lPageNo As Integer
 
         Dim sData() As String
         Dim sCode As String
@@ -448,9 +448,9 @@ Public Class SheetConverter
                 Exit Function
             End If
 
-            mlPageTotal = .Rows.Count
-            lRecPage = 1
-            lPrintPage = 1
+            lRowCount = .Rows.Count
+            lPageNo = 1
+            lLineNo = 1
             lRow = 0
             sCode = ""
 
@@ -460,13 +460,13 @@ Public Class SheetConverter
             lParentRow = CInt(Database.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & genumReport.eDaika2))
             If lParentRow = -1 Then lParentRow = 0
 
-            While (lRow < mlPageTotal)
+            While (lRow < lRowCount)
 
                 ' Same as lRow Mod 42 = 0, the start of a 42-row page. Its header takes 7 rows
                 ' before the first item pair.
                 If (lRow + 1) Mod 42 = 1 Then
                     '進捗状況の表示
-                    gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRow / mlPageTotal * (lMsgEnd - lMsgStart)) + lMsgStart)
+                    gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRow / lRowCount * (lMsgEnd - lMsgStart)) + lMsgStart)
 
                     Array.Clear(sData, 0, sData.Length)
 
@@ -509,17 +509,17 @@ Public Class SheetConverter
                     ' As on the breakdown sheet, a new code opens a new ReportNo with a LineNo 0
                     ' header row.
                     If sCode = sData(33) Then
-                        lRecPage = lRecPage + 1
+                        lPageNo = lPageNo + 1
                     Else
-                        lRecPage = lRecPage + 1
+                        lPageNo = lPageNo + 1
                         lParentRow = lParentRow + 1
-                        lPrintPage = 1
+                        lLineNo = 1
 
                         Database.AddNew("PdfStreamHead")
                         Database.AddData("ReportId", genumReport.eDaika2)
                         Database.AddData("ReportNo", lParentRow)
                         Database.AddData("LineNo", 0)
-                        Database.AddData("PageNo", lRecPage)
+                        Database.AddData("PageNo", lPageNo)
                         For lCol = genumCol.eMusi To genumCol.eLast
                             If lCol = genumCol.eUnit Then
                                 Database.AddData(gsColName(lCol), sData(lCol))
@@ -583,8 +583,8 @@ Public Class SheetConverter
                     Database.AddNew("PdfStreamHead")
                     Database.AddData("ReportId", genumReport.eDaika2)
                     Database.AddData("ReportNo", lParentRow)
-                    Database.AddData("LineNo", lPrintPage)
-                    Database.AddData("PageNo", lRecPage)
+                    Database.AddData("LineNo", lLineNo)
+                    Database.AddData("PageNo", lPageNo)
                     For lCol = genumCol.eMusi To genumCol.eLast
                         If lCol = genumCol.eUnit Then
                             Database.AddData(gsColName(lCol), sData(lCol))
@@ -595,21 +595,21 @@ Public Class SheetConverter
                     Database.AddUpdate()
                 End If
 
-                lPrintPage = lPrintPage + 1
+                lLineNo = lLineNo + 1
                 lRow = lRow + 2
 
                 ' (lRow + 1) Mod 42 = 36 means row 35 of a 42-row page. Items sit in row pairs 7-8
                 ' through 33-34. At row 35 the jump of 7 lands on row 42, the next page header.
                 If (lRow + 1) Mod 42 = 36 Then
-                    lRecPage = lRecPage + 1
+                    lPageNo = lPageNo + 1
                     lRow = lRow + 7
                     '進捗状況の表示
-                    gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRow / mlPageTotal * (lMsgEnd - lMsgStart)) + lMsgStart)
+                    gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRow / lRowCount * (lMsgEnd - lMsgStart)) + lMsgStart)
                 ElseIf lRow Mod 42 = 0 Then
-                    lRecPage = lRecPage + 1
+                    lPageNo = lPageNo + 1
                     lRow = lRow + 1
                     '進捗状況の表示
-                    gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRow / mlPageTotal * (lMsgEnd - lMsgStart)) + lMsgStart)
+                    gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRow / lRowCount * (lMsgEnd - lMsgStart)) + lMsgStart)
                 End If
 
             End While
