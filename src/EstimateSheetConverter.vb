@@ -101,16 +101,16 @@ Public Class EstimateSheetConverter
         Dim lRow As Integer
         Dim sWork1 As Decimal
         Dim lWork1 As Integer
-        Dim lWork2 As Integer
+        Dim lLineNo As Integer
         Dim lWork3 As Integer
         Dim lIndex As Integer
-        Dim lLineCount As Integer
+        Dim lPageNo As Integer
         Dim uHyoshi(40) As String
         Dim vWork1() As String
         Dim sSuryo As Decimal
         Dim sWork2 As String
         Dim lCount As Integer
-        Dim sSuryo1 As String
+        Dim sCode As String
         Dim lFindMeisai As Boolean
 
         '**********************************************************************
@@ -120,8 +120,8 @@ Public Class EstimateSheetConverter
         With xlsSheet
             lCount = .Rows.Count
 
-            lLineCount = 1
-            lWork2 = 1
+            lPageNo = 1
+            lLineNo = 1
             lRow = 0
             sSuryo = 1
             lFindMeisai = False
@@ -150,7 +150,7 @@ Public Class EstimateSheetConverter
                         sWork2 = .Item(lWork1, 0).Text
 
                         ' Reading stops at the direct-cost heading, and the outer loop also ends.
-                        ' The exit skips the lWork2 increment for this slot.
+                        ' The exit skips the lLineNo increment for this slot.
                         If sWork2 = "＊直接工事費＊" Or sWork2 = "＊直接委託費＊" Then
                             lFindMeisai = True
                             Exit For
@@ -200,13 +200,13 @@ Public Class EstimateSheetConverter
                                         uHyoshi(27) = Round(CDbl(sWork1 * sSuryo), 4)
                                     End If
 
-                                    sSuryo1 = .Item(lWork1 + 3, 51).Text
-                                    If InStr(sSuryo1, "代価表") <> 0 Then
+                                    sCode = .Item(lWork1 + 3, 51).Text
+                                    If InStr(sCode, "代価表") <> 0 Then
                                         ' The text must contain 号. This keeps the text from the
                                         ' second character up to the one before 号, so "第1-2号代価表"
                                         ' gives "1-2".
-                                        sSuryo1 = Mid(sSuryo1, 2, InStr(sSuryo1, "号") - 2)
-                                        vWork1 = Split(sSuryo1, "-")
+                                        sCode = Mid(sCode, 2, InStr(sCode, "号") - 2)
+                                        vWork1 = Split(sCode, "-")
                                         lWork3 = 0
                                         For lIndex = UBound(vWork1) To 0 Step -1
                                             If IsNumeric(vWork1(lIndex)) Then
@@ -228,18 +228,18 @@ Public Class EstimateSheetConverter
                             ' Only rows that set a unit are saved. Level 0 and any level not
                             ' handled here, such as 5, are never written.
                             If Len(uHyoshi(26)) > 0 Then
-                                Call SaveDBLineData(genumReport.eUtiwake, 0, lWork2, lLineCount, uHyoshi)
+                                Call SaveDBLineData(genumReport.eUtiwake, 0, lLineNo, lPageNo, uHyoshi)
                             End If
                         End If
                         ' This counts every 4-row slot, blank or not, so it follows slot position
                         ' across pages.
-                        lWork2 = lWork2 + 1
+                        lLineNo = lLineNo + 1
                     Next
                 End If
 
                 If lFindMeisai = True Then Exit For
 
-                lLineCount = lLineCount + 1
+                lPageNo = lPageNo + 1
                 ' This maps the row to the progress range. Row 86 of 430 with 0 to 100 gives 20.
                 gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRow / lCount * (lMsgEnd - lMsgStart)) + lMsgStart)
 
@@ -265,16 +265,16 @@ Public Class EstimateSheetConverter
 
         Dim lRow As Integer
         Dim lWork1 As Integer
-        Dim lWork2 As Integer
+        Dim lPageNo As Integer
         Dim lWork3 As Integer
         Dim lIndex As Integer
-        Dim lLineCount As Integer
+        Dim lLineNo As Integer
         Dim uHyoshi(40) As String
         Dim vWork1() As String
         Dim lDaikaNo As Integer
-        Dim sHinmei As String
+        Dim sLastCode As String
         Dim lCount As Integer
-        Dim sSuryo1 As String
+        Dim sCode As String
         Dim lFindMeisai As Boolean
         Dim lGougaku As Decimal
         Dim lTankaGougaku As Decimal
@@ -288,10 +288,10 @@ Public Class EstimateSheetConverter
         With xlsSheet
             lCount = .Rows.Count
 
-            lWork2 = 1
-            lLineCount = 1
+            lPageNo = 1
+            lLineNo = 1
             lRow = 0
-            sHinmei = ""
+            sLastCode = ""
 
             ' Analysis-table numbers continue after the highest already stored for this report, so
             ' repeated imports do not reuse numbers.
@@ -350,9 +350,9 @@ Public Class EstimateSheetConverter
                         uHyoshi(26) = "式"
                         uHyoshi(27) = "1"
                     End If
-                    sSuryo1 = Trim(.Item(lRow + 2, 2).Text)
-                    sSuryo1 = Mid(sSuryo1, 2, InStr(sSuryo1, "号") - 2)
-                    vWork1 = Split(sSuryo1, "-")
+                    sCode = Trim(.Item(lRow + 2, 2).Text)
+                    sCode = Mid(sCode, 2, InStr(sCode, "号") - 2)
+                    vWork1 = Split(sCode, "-")
                     lWork3 = 0
                     For lIndex = UBound(vWork1) To 0 Step -1
                         If IsNumeric(vWork1(lIndex)) Then
@@ -363,17 +363,17 @@ Public Class EstimateSheetConverter
                     Next
                     uHyoshi(33) = lWork3
                     ' A table that runs onto the next page repeats the same code. Its header is
-                    ' not saved again, and lDaikaNo and lLineCount carry on, so the lines join the
+                    ' not saved again, and lDaikaNo and lLineNo carry on, so the lines join the
                     ' same table.
-                    If sHinmei = uHyoshi(33) Then
-                        lWork2 = lWork2 + 1
+                    If sLastCode = uHyoshi(33) Then
+                        lPageNo = lPageNo + 1
                     Else
-                        lWork2 = lWork2 + 1
+                        lPageNo = lPageNo + 1
                         lDaikaNo = lDaikaNo + 1
-                        lLineCount = 1
+                        lLineNo = 1
 
-                        Call SaveDBLineData(genumReport.eDaika1, lDaikaNo, 0, lWork2, uHyoshi)
-                        sHinmei = uHyoshi(33)
+                        Call SaveDBLineData(genumReport.eDaika1, lDaikaNo, 0, lPageNo, uHyoshi)
+                        sLastCode = uHyoshi(33)
                     End If
                     For lWork1 = lRow + 6 To lRow + 39 Step 3
                         ' Detail lines end at the total or per-unit row, so those rows are never
@@ -398,10 +398,10 @@ Public Class EstimateSheetConverter
                         '↓'S13.07.08
                         uHyoshi(27) = ThatsNullNum(.Item(lWork1 + 1, 19).Text)
                         '↑
-                        sSuryo1 = .Item(lWork1, 50).Text
-                        If InStr(sSuryo1, "代価表") <> 0 Then
-                            sSuryo1 = Mid(sSuryo1, 2, InStr(sSuryo1, "号") - 2)
-                            vWork1 = Split(sSuryo1, "-")
+                        sCode = .Item(lWork1, 50).Text
+                        If InStr(sCode, "代価表") <> 0 Then
+                            sCode = Mid(sCode, 2, InStr(sCode, "号") - 2)
+                            vWork1 = Split(sCode, "-")
                             lWork3 = 0
                             For lIndex = UBound(vWork1) To 0 Step -1
                                 If IsNumeric(vWork1(lIndex)) Then
@@ -418,9 +418,9 @@ Public Class EstimateSheetConverter
                         uHyoshi(35) = .Item(lWork1 + 2, 44).Text
                         ' Rows with an empty name are not saved but still use up a line number.
                         If uHyoshi(24) <> "" Then
-                            Call SaveDBLineData(genumReport.eDaika1, lDaikaNo, lLineCount, lWork2, uHyoshi)
+                            Call SaveDBLineData(genumReport.eDaika1, lDaikaNo, lLineNo, lPageNo, uHyoshi)
                         End If
-                        lLineCount = lLineCount + 1
+                        lLineNo = lLineNo + 1
                     Next
                 End If
                 gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRow / lCount * (lMsgEnd - lMsgStart)) + lMsgStart)
