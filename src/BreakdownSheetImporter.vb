@@ -88,8 +88,8 @@ Public Class BreakdownSheetImporter
 		Dim bKansei As Boolean
 		
 		Dim iCol As genumCol
-		Dim l0400kCnt As Integer
-		Dim lKaisou As Integer
+		Dim lItemCount As Integer
+		Dim lSheetRow As Integer
 		Dim lRecCnt As Integer
 		Dim lPage As Integer
 		Dim lLine As Integer
@@ -105,19 +105,19 @@ Public Class BreakdownSheetImporter
 			lRecCnt = .Rows.Count
 			lPage = 1
 			lLine = 1
-			lKaisou = 0
+			lSheetRow = 0
 			
 			' "工事区分、工種、種別" を探す
-			Do While (lKaisou < lRecCnt - 1)
-				If .Item(lKaisou, 1).Text = "工事区分・工種・種別" Then
-					lKaisou = lKaisou + 1
+			Do While (lSheetRow < lRecCnt - 1)
+				If .Item(lSheetRow, 1).Text = "工事区分・工種・種別" Then
+					lSheetRow = lSheetRow + 1
 					Exit Do
 				End If
-				lKaisou = lKaisou + 1
+				lSheetRow = lSheetRow + 1
 			Loop 
 			
 			' 工事種類の取得
-			Do While (lKaisou < lRecCnt - 1)
+			Do While (lSheetRow < lRecCnt - 1)
 				
 				Call Array.Clear(sRec, 0, sRec.Length)
 				
@@ -128,12 +128,12 @@ Public Class BreakdownSheetImporter
 				sRec(32) = "0" : sRec(33) = "0" : sRec(34) = "0"
 				
 				' Line breaks are removed so the prefix tests below see one line of text.
-				sHinmei = Replace(Replace(ThatsNull(.Item(lKaisou, 1).Text), vbLf, ""), vbCr, "")
+				sHinmei = Replace(Replace(ThatsNull(.Item(lSheetRow, 1).Text), vbLf, ""), vbCr, "")
 				
 				' 工事名称をみつけた時点で処理を終了する
-				If InStr(.Item(lKaisou, 1).Text, "・・・間接工事費") > 0 Then
-					For lKaisou = lKaisou + 1 To lRecCnt - 1
-						sHinmei = ThatsNull(.Item(lKaisou, 1).Text)
+				If InStr(.Item(lSheetRow, 1).Text, "・・・間接工事費") > 0 Then
+					For lSheetRow = lSheetRow + 1 To lRecCnt - 1
+						sHinmei = ThatsNull(.Item(lSheetRow, 1).Text)
 						If Len(sHinmei) > 0 Then
 							If Left(sHinmei, 1) = "【" Then
 								lPage = lPage + 1
@@ -144,9 +144,9 @@ Public Class BreakdownSheetImporter
 							End If
 						End If
 					Next 
-					' Without a "【" row, the For ends with lKaisou equal to lRecCnt and parsing
+					' Without a "【" row, the For ends with lSheetRow equal to lRecCnt and parsing
 					' stops.
-					If lKaisou > lRecCnt - 1 Then
+					If lSheetRow > lRecCnt - 1 Then
 						Exit Do
 					End If
 				End If
@@ -181,11 +181,11 @@ Public Class BreakdownSheetImporter
 					Else
 						' Item lines take the second name part from column 2, quantity from column
 						' 3 and unit from column 4.
-						sRec(25) = Replace(Replace(ThatsNull(.Item(lKaisou, 2).Text), vbLf, ""), vbCr, "")
-						sRec(26) = ThatsNull(.Item(lKaisou, 4).Text)
-						sRec(27) = ThatsNullNum(.Item(lKaisou, 3).Text)
-						l0400kCnt = l0400kCnt + 1
-						sRec(33) = CStr(l0400kCnt)
+						sRec(25) = Replace(Replace(ThatsNull(.Item(lSheetRow, 2).Text), vbLf, ""), vbCr, "")
+						sRec(26) = ThatsNull(.Item(lSheetRow, 4).Text)
+						sRec(27) = ThatsNullNum(.Item(lSheetRow, 3).Text)
+						lItemCount = lItemCount + 1
+						sRec(33) = CStr(lItemCount)
 						sRec(34) = "6"
 					End If
 					
@@ -214,10 +214,10 @@ Public Class BreakdownSheetImporter
 					lLine = lLine + 1
 				End If
 				
-				lKaisou = lKaisou + 1
-				' Runs every 10 rows. With 200 rows, lKaisou 9 gives Int(9 / 200 * 80) + 10 = 13.
-				If (lKaisou + 1) Mod 10 = 0 Then
-					Call gclsXls.ProgressSub(sMsg1, sMsg2, Int(lKaisou / lRecCnt * (lMsgEnd - lMsgStart)) + lMsgStart)
+				lSheetRow = lSheetRow + 1
+				' Runs every 10 rows. With 200 rows, lSheetRow 9 gives Int(9 / 200 * 80) + 10 = 13.
+				If (lSheetRow + 1) Mod 10 = 0 Then
+					Call gclsXls.ProgressSub(sMsg1, sMsg2, Int(lSheetRow / lRecCnt * (lMsgEnd - lMsgStart)) + lMsgStart)
 				End If
 			Loop 
 		End With

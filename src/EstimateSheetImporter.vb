@@ -91,8 +91,8 @@ Public Class EstimateSheetImporter
 		On Error Resume Next
 		
 		Dim iCol As genumCol
-		Dim l0400kCnt As Integer
-		Dim lKaisou As Integer
+		Dim lItemCount As Integer
+		Dim lSheetRow As Integer
 		Dim lRecCnt As Integer
 		Dim lPage As Integer
 		Dim lLine As Integer
@@ -124,20 +124,20 @@ Public Class EstimateSheetImporter
 			lRecCnt = .Rows.Count
 			lPage = 1
 			lLine = 1
-			lKaisou = 0
+			lSheetRow = 0
 			
 			' "費目、工種、施工名称など" を探す
-			Do While (lKaisou < lRecCnt - 1)
-				If .Item(lKaisou, 0).Text = "費目・工種・施工名称など" Then
-					lKaisou = lKaisou + 1
+			Do While (lSheetRow < lRecCnt - 1)
+				If .Item(lSheetRow, 0).Text = "費目・工種・施工名称など" Then
+					lSheetRow = lSheetRow + 1
 					Exit Do
 				End If
-				lKaisou = lKaisou + 1
+				lSheetRow = lSheetRow + 1
 			Loop
 			
 			' 工事種類の取得
-			Do While (lKaisou < lRecCnt)
-				If .Item(lKaisou, 0).Text = "直接工事費" Then
+			Do While (lSheetRow < lRecCnt)
+				If .Item(lSheetRow, 0).Text = "直接工事費" Then
 					Exit Do
 				End If
 				
@@ -154,7 +154,7 @@ Public Class EstimateSheetImporter
 				' The rightmost filled cell of columns 1 to 4 sets the level; text in columns 1
 				' and 3 gives level 2. Each cell is also copied into sRec(20) to sRec(23).
 				For iCol = 1 To 4
-					sRec(20 + (iCol - 1)) = ThatsNull(.Item(lKaisou, iCol).Text)
+					sRec(20 + (iCol - 1)) = ThatsNull(.Item(lSheetRow, iCol).Text)
 					If Len(sRec(20 + (iCol - 1))) > 0 Then
 						lLevel = iCol - 1
 					End If
@@ -162,7 +162,7 @@ Public Class EstimateSheetImporter
 				
 				' Text in column 5 drops the row, unless column 6 holds a name, which sets level 4
 				' below.
-				If Len(ThatsNull(.Item(lKaisou, 5).Text)) > 0 Then
+				If Len(ThatsNull(.Item(lSheetRow, 5).Text)) > 0 Then
 					lLevel = -1
 				End If
 				
@@ -170,7 +170,7 @@ Public Class EstimateSheetImporter
 				Dim sHinmei As String
 				Dim sHinmei1 As String
 				Dim sHinmei2 As String
-				sHinmei = ThatsNull(.Item(lKaisou, 6).Text)
+				sHinmei = ThatsNull(.Item(lSheetRow, 6).Text)
 				sHinmei1 = ""
 				sHinmei2 = ""
 				If Len(sHinmei) > 0 Then
@@ -201,20 +201,20 @@ Public Class EstimateSheetImporter
 					sRec(26) = "式"
 					sRec(27) = "1"
 				Else
-					sRec(26) = DeleteDoubleSpace(.Item(lKaisou, 8).Text)
+					sRec(26) = DeleteDoubleSpace(.Item(lSheetRow, 8).Text)
 					' An empty unit is stored as one full-width space. The unit column is written
 					' without Trim or DeleteDoubleSpace, so the placeholder stays.
 					If Len(sRec(26)) = 0 Then
 						sRec(26) = "　"
 					End If
-					sRec(27) = GetNumericString(.Item(lKaisou, 7).Text)
+					sRec(27) = GetNumericString(.Item(lSheetRow, 7).Text)
 					If Not IsNumeric(sRec(27)) Then
 						sRec(27) = "0"
 					End If
-					' l0400kCnt counts only level 4 rows, so item lines are numbered 1, 2, 3 in
+					' lItemCount counts only level 4 rows, so item lines are numbered 1, 2, 3 in
 					' field 33 straight across headings.
-					l0400kCnt = l0400kCnt + 1
-					sRec(33) = CStr(l0400kCnt)
+					lItemCount = lItemCount + 1
+					sRec(33) = CStr(lItemCount)
 					sRec(34) = "6"
 				End If
 				
@@ -237,11 +237,11 @@ Public Class EstimateSheetImporter
 				End If
 				
 				lLine = lLine + 1
-				lKaisou = lKaisou + 1
-				If (lKaisou + 1) Mod 40 = 0 Then
-					' Runs when lKaisou is 39, 79 and so on. With 400 rows, lKaisou 39 gives
+				lSheetRow = lSheetRow + 1
+				If (lSheetRow + 1) Mod 40 = 0 Then
+					' Runs when lSheetRow is 39, 79 and so on. With 400 rows, lSheetRow 39 gives
 					' Int(39 / 400 * 80) + 10 = 17.
-					Call gclsXls.ProgressSub(sMsg1, sMsg2, Int(lKaisou / lRecCnt * (lMsgEnd - lMsgStart)) + lMsgStart)
+					Call gclsXls.ProgressSub(sMsg1, sMsg2, Int(lSheetRow / lRecCnt * (lMsgEnd - lMsgStart)) + lMsgStart)
 				End If
 			Loop 
 		End With
