@@ -12,7 +12,6 @@ Public Class BreakdownSheetImporter
 	' 2016/09/07 <-----
 	
 	Public Sub GetFileNames(ByRef sFileNames() As String)
-		'UPGRADE_WARNING: On Error package  を相違する方向に変換してください。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm'をクリックしてください。
 		On Error Resume Next
 		
 		ReDim sFileNames(0)
@@ -21,7 +20,6 @@ Public Class BreakdownSheetImporter
 	End Sub
 	
 	Public Sub GetSheetNames(ByRef sSheetNames() As String)
-		'UPGRADE_WARNING: On Error package  を相違する方向に変換してください。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm'をクリックしてください。
 		On Error Resume Next
 		
 		ReDim sSheetNames(0)
@@ -34,7 +32,6 @@ Public Class BreakdownSheetImporter
 	''' under resumed errors.
 	''' </summary>
 	Public Sub GetDocumentNames(ByRef sDocumentNames(,) As String)
-		'UPGRADE_WARNING: On Error package  を相違する方向に変換してください。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm'をクリックしてください。
 		On Error Resume Next
 		
 		sDocumentNames(0, 4) = "内訳表"
@@ -44,7 +41,6 @@ Public Class BreakdownSheetImporter
 	End Sub
 	
 	Public Function XlsToMdbInitType() As Integer
-		'UPGRADE_WARNING: On Error package  を相違する方向に変換してください。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm'をクリックしてください。
 		On Error Resume Next
 		
 		
@@ -62,7 +58,6 @@ Public Class BreakdownSheetImporter
 	End Function
 	
 	Public Function XlsToMdb(ByRef xlsBook As C1XLBook, ByRef sSheetName As String) As Integer
-		'UPGRADE_WARNING: On Error package  を相違する方向に変換してください。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm'をクリックしてください。
 		On Error Resume Next
 		
 		If sSheetName = "内訳書" Then
@@ -82,7 +77,6 @@ Public Class BreakdownSheetImporter
 	
 	'↓ 下記 function xls_to_mdb_utiwake で処理してください
 	Private Function XlsToMdbUtiwake(ByRef xlsBook As C1XLBook, ByVal sMsg1 As String, ByVal sMsg2 As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
-		'UPGRADE_WARNING: On Error package  を相違する方向に変換してください。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm'をクリックしてください。
 		On Error Resume Next
 		
 		Dim bKansei As Boolean

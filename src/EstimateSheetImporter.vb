@@ -13,7 +13,6 @@ Public Class EstimateSheetImporter
 	' 2016/09/07 <-----
 	
 	Public Sub GetFileNames(ByRef sFileNames() As String)
-		'UPGRADE_WARNING: On Error package  を相違する方向に変換してください。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm'をクリックしてください。
 		On Error Resume Next
 		
 		ReDim sFileNames(0)
@@ -22,7 +21,6 @@ Public Class EstimateSheetImporter
 	End Sub
 	
 	Public Sub GetSheetNames(ByRef sSheetNames() As String)
-		'UPGRADE_WARNING: On Error package  を相違する方向に変換してください。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm'をクリックしてください。
 		On Error Resume Next
 		
 		ReDim sSheetNames(0)
@@ -35,7 +33,6 @@ Public Class EstimateSheetImporter
 	''' errors resumed, a smaller array just skips the writes.
 	''' </summary>
 	Public Sub GetDocumentNames(ByRef sDocumentNames(,) As String)
-		'UPGRADE_WARNING: On Error package  を相違する方向に変換してください。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm'をクリックしてください。
 		On Error Resume Next
 		
 		sDocumentNames(0, 4) = "工事費内訳表"
@@ -45,7 +42,6 @@ Public Class EstimateSheetImporter
 	End Sub
 	
 	Public Function XlsToMdbInitType() As Integer
-		'UPGRADE_WARNING: On Error package  を相違する方向に変換してください。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm'をクリックしてください。
 		On Error Resume Next
 		
 		
@@ -67,7 +63,6 @@ Public Class EstimateSheetImporter
 	''' shown and cleared here.
 	''' </summary>
 	Public Function XlsToMdb(ByRef xlsBook As C1XLBook, ByRef sSheetName As String) As Integer
-		'UPGRADE_WARNING: On Error package  を相違する方向に変換してください。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm'をクリックしてください。
 		On Error Resume Next
 		
 		If sSheetName = "ESTIMA" Then
@@ -87,7 +82,6 @@ Public Class EstimateSheetImporter
 	
 	'↓ 下記 functionxls_to_mdb_utiwake で処理してください
 	Private Function XlsToMdbUtiwake(ByRef xlsBook As C1XLBook, ByVal sMsg1 As String, ByVal sMsg2 As String, ByVal lMsgStart As Integer, ByVal lMsgEnd As Integer) As Integer
-		'UPGRADE_WARNING: On Error package  を相違する方向に変換してください。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm'をクリックしてください。
 		On Error Resume Next
 		
 		Dim iCol As genumCol
