@@ -268,12 +268,12 @@ Public Class ProgressReporter
                                 ' Here the entry is report id, UserCode and PageNo. The whole page
                                 ' of the matching ReportNo is deleted.
                                 t = CInt(ThatsNullNum(sPos(0)))
-                                p = CInt(ThatsNullNum(sPos(1)))
-                                c = CInt(ThatsNullNum(sPos(2)))
-                                sSelect = dt.Select("ReportId=" & t & " AND UserCode=" & p & " AND PageNo=" & c)
+                                c = CInt(ThatsNullNum(sPos(1)))
+                                p = CInt(ThatsNullNum(sPos(2)))
+                                sSelect = dt.Select("ReportId=" & t & " AND UserCode=" & c & " AND PageNo=" & p)
                                 If Not sSelect Is Nothing AndAlso sSelect.Length > 0 Then
                                     i = CInt(sSelect(0).Item("ReportNo"))
-                                    Database.Execute("DELETE FROM PdfStreamHead WHERE ReportId=" & t & " AND ReportNo=" & i & " AND PageNo=" & c & ";")
+                                    Database.Execute("DELETE FROM PdfStreamHead WHERE ReportId=" & t & " AND ReportNo=" & i & " AND PageNo=" & p & ";")
                                 End If
                             End If
                     End Select
